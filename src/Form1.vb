@@ -142,6 +142,7 @@ Public Class Form1
         TextBox14.Multiline = "True"
         TextBox14.Size = New Size(400, 60)
         TextBox14.ScrollBars = ScrollBars.Vertical
+        TextBox14.AcceptsReturn = True
         Me.Controls.Add(Label14)
         Me.Controls.Add(TextBox14)
         Label15.Text = "Comments"
@@ -152,6 +153,7 @@ Public Class Form1
         TextBox15.Multiline = "True"
         TextBox15.Size = New Size(400, 60)
         TextBox15.ScrollBars = ScrollBars.Vertical
+        TextBox15.AcceptsReturn = True
         Me.Controls.Add(Label15)
         Me.Controls.Add(TextBox15)
         LabelErr.Size = New Size(600, 20)
@@ -164,8 +166,8 @@ Public Class Form1
         Dim AttachButton As New System.Windows.Forms.Button
         Dim EmailButton As New System.Windows.Forms.Button
         Dim ExportButton As New System.Windows.Forms.Button
-        ' With the default AcceptsReturn setting, Enter in any box, including the multiline ones,
-        ' triggers Save instead of starting a new line.
+        ' Enter in the one-line boxes triggers Save; the two multiline boxes accept Enter as a new
+        ' line.
         AcceptButton = SubmitButton
 
 
@@ -226,9 +228,10 @@ Public Class Form1
         panel1.BorderStyle = BorderStyle.Fixed3D
         panel1.BackColor = Color.Khaki
         panel1.AutoScroll = True
-        ' TopDown with AutoScroll stacks the file buttons in one column and adds a scroll bar when
-        ' they exceed 600 pixels.
+        ' TopDown without wrapping, with AutoScroll, stacks the file buttons in one column and adds
+        ' a scroll bar when they exceed 600 pixels.
         panel1.FlowDirection = FlowDirection.TopDown
+        panel1.WrapContents = False
         Me.Controls.Add(panel1)
 
         labelcopy.Text = "© 2008 EvraNo LLC, All Rights Reserved."
@@ -571,11 +574,10 @@ Public Class Form1
             Dim record_filename As String = main_directory & "/" & reg_match.Replace(TextBox4.Text, " ") & " " & reg_match.Replace(TextBox5.Text, " ") & " " & reg_match.Replace(TextBox6.Text, " ")
             Dim [of] As New OpenFileDialog
             If [of].ShowDialog = DialogResult.OK Then
-                ' Keeps only the part after the last backslash, the file name without its folder.
-                record_filename = record_filename & " " & [of].FileName.Substring([of].FileName.LastIndexOf("\") + 1)
-                ' File.Copy without overwrite throws if the same file was already attached to this
-                ' record.
-                File.Copy([of].FileName, record_filename)
+                ' Keeps only the part after the last directory separator, the file name without its folder.
+                record_filename = record_filename & " " & [of].FileName.Substring([of].FileName.LastIndexOf(Path.DirectorySeparatorChar) + 1)
+                ' Attaching the same file again to this record replaces the earlier copy.
+                File.Copy([of].FileName, record_filename, True)
                 ListFiles(sender, e)
             End If
         End If

@@ -33,7 +33,10 @@ Public Class Form1Tests
             If dialog IsNot form AndAlso dialog.Visible AndAlso answered.Add(dialog) Then
                 Dim message As FieldInfo = dialog.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 seen.Add(If(message Is Nothing, String.Join(" ", AllControls(dialog).Select(Function(c) c.Text)), message.GetValue(dialog)))
-                If answers.Count > 0 Then answers.Dequeue()(dialog) Else dialog.DialogResult = DialogResult.Cancel
+                Dim answer As Action(Of Form) = Sub(d) d.DialogResult = DialogResult.Cancel
+                If answers.Count > 0 Then answer = answers.Dequeue()
+                ' Answered after the tick, so a dialog that the answer opens gets its tick too.
+                dialog.BeginInvoke(answer, dialog)
             End If
         Next
     End Sub
@@ -69,6 +72,15 @@ Public Class Form1Tests
         Return Sub(dialog)
                    AllControls(dialog).OfType(Of TextBox).First().Text = text
                    Click(dialog, "OK")
+               End Sub
+    End Function
+
+    ' Answers an OpenFileDialog: types the path as the file name and clicks Open.
+    Private Shared Function Choosing(ByVal file As String) As Action(Of Form)
+        Return Sub(dialog)
+                   Dim fileName As Control = AllControls(dialog).First(Function(c) c.Text = "File name:")
+                   AllControls(dialog).OfType(Of ComboBox).First(Function(c) c.Top = fileName.Top).Text = file
+                   Click(dialog, "Open")
                End Sub
     End Function
 
@@ -243,6 +255,34 @@ Public Class Form1Tests
         Start()
         form.Menu.MenuItems(0).MenuItems(3).PerformClick()
         Assert.True(form.IsDisposed)
+    End Sub
+
+    <Fact>
+    Public Sub AttachCopiesFileBesideRecordAndItsButtonOffersDelete()
+        Start()
+        Click(form, "Attach a file to Current Record")
+        Assert.Equal("Please fill the required fields marked with a red *", Field(Of Label)("LabelErr").Text)
+
+        Save("Ann", "Hey Jude", "Help")
+        Click(form, "Reset")
+        Click(Field(Of FlowLayoutPanel)("panel1"), "Ann Hey Jude Help.xml")
+        Dim attached As String = Path.Combine(folder, "lyrics.txt")
+        Dim copy As String = Path.Combine(data, "Ann Hey Jude Help lyrics.txt")
+        For Each bytes As Byte() In {New Byte() {1, 2, 3}, New Byte() {4, 5}}
+            File.WriteAllBytes(attached, bytes)
+            answers.Enqueue(Choosing(attached))
+            Click(form, "Attach a file to Current Record")
+            Assert.Equal(bytes, File.ReadAllBytes(copy))
+        Next
+        Assert.Equal({"Ann Hey Jude Help lyrics.txt", "Ann Hey Jude Help.xml"}, Listed())
+        Assert.Equal(Drawing.Color.Cyan, ListButtons()(0).BackColor)
+
+        answers.Enqueue(Press("Cancel"))
+        answers.Enqueue(Press("Yes"))
+        ListButtons()(0).PerformClick()
+        Assert.Equal({"Ann Hey Jude Help.xml"}, Listed())
+        Assert.False(File.Exists(copy))
+        Assert.Equal("Delete attached file", seen.Last())
     End Sub
 
 End Class
