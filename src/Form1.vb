@@ -385,8 +385,8 @@ Public Class Form1
             Case "&Print Current Record"
                 ' print.txt is written in the working directory by Clickhandler when a record is
                 ' loaded. This only shows the last loaded record, not what is currently typed in
-                ' the boxes.
-                Process.Start("print.txt")
+                ' the boxes, and nothing before a record is loaded.
+                If File.Exists("print.txt") Then Process.Start("print.txt")
             Case "Print All &Data"
                 Printalldata(sender, e)
             Case "&Export All Data"

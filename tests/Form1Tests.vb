@@ -190,6 +190,9 @@ Public Class Form1Tests
     <Fact>
     Public Sub ClickingRecordLoadsItAndWritesPrintFile()
         Start()
+        Dim printMenu As MenuItem = form.Menu.MenuItems(0).MenuItems(0)
+        printMenu.PerformClick()
+        Assert.False(File.Exists("print.txt"))
         Save(Values())
         Click(form, "Reset")
         Click(Field(Of FlowLayoutPanel)("panel1"), "value 4 value 5 value 6.xml")
@@ -197,6 +200,7 @@ Public Class Form1Tests
         Dim print As String() = File.ReadAllLines("print.txt")
         Assert.Equal("Music Listening Tracker", print(0))
         Assert.Equal(Enumerable.Range(4, 12).Select(Function(n) Field(Of Label)("Label" & n).Text & ": value " & n), print.Skip(2))
+        Assert.Throws(Of ComponentModel.Win32Exception)(Sub() printMenu.PerformClick())
     End Sub
 
     <Fact>
