@@ -558,8 +558,8 @@ Public Class Form1
 
     ''' <summary>
     ''' An attachment is a copy stored beside the records. Its name is the record base name, a
-    ''' space, then the original file name, for example "Ann Song Album photo.jpg". It has no link
-    ''' beyond that shared prefix.
+    ''' space, then the original file name, for example "Ann Song Album photo.jpg" (an .xml file
+    ''' gets ".txt" added). It has no link beyond that shared prefix.
     ''' </summary>
     Private Sub ButtonAttach_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         LabelErr.Text = ""
@@ -576,6 +576,8 @@ Public Class Form1
             If [of].ShowDialog = DialogResult.OK Then
                 ' Keeps only the part after the last directory separator, the file name without its folder.
                 record_filename = record_filename & " " & [of].FileName.Substring([of].FileName.LastIndexOf(Path.DirectorySeparatorChar) + 1)
+                ' An attached .xml file gets ".txt" added, so that it is not taken for a record.
+                If record_filename.EndsWith(".xml", StringComparison.OrdinalIgnoreCase) Then record_filename = record_filename & ".txt"
                 ' Attaching the same file again to this record replaces the earlier copy.
                 File.Copy([of].FileName, record_filename, True)
                 ListFiles(sender, e)

@@ -278,13 +278,17 @@ Public Class Form1Tests
             Click(form, "Attach a file to Current Record")
             Assert.Equal(bytes, File.ReadAllBytes(copy))
         Next
-        Assert.Equal({"Ann Hey Jude Help lyrics.txt", "Ann Hey Jude Help.xml"}, Listed())
-        Assert.Equal(Drawing.Color.Cyan, ListButtons()(0).BackColor)
+        File.WriteAllText(Path.Combine(folder, "lyrics.xml"), "<lyrics/>")
+        answers.Enqueue(Choosing(Path.Combine(folder, "lyrics.xml")))
+        Click(form, "Attach a file to Current Record")
+        Assert.Equal("<lyrics/>", File.ReadAllText(Path.Combine(data, "Ann Hey Jude Help lyrics.xml.txt")))
+        Assert.Equal({"Ann Hey Jude Help lyrics.txt", "Ann Hey Jude Help lyrics.xml.txt", "Ann Hey Jude Help.xml"}, Listed())
+        Assert.Equal({True, True, False}, ListButtons().Select(Function(b) b.BackColor = Drawing.Color.Cyan))
 
         answers.Enqueue(Press("Cancel"))
         answers.Enqueue(Press("Yes"))
         ListButtons()(0).PerformClick()
-        Assert.Equal({"Ann Hey Jude Help.xml"}, Listed())
+        Assert.Equal({"Ann Hey Jude Help lyrics.xml.txt", "Ann Hey Jude Help.xml"}, Listed())
         Assert.False(File.Exists(copy))
         Assert.Equal("Delete attached file", seen.Last())
     End Sub
