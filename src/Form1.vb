@@ -592,7 +592,7 @@ Public Class Form1
         Dim email_address As String = "mailto:?body=%0A%0A%0A"
         ' Characters outside this set are replaced by a space so they do not break the URI. Label
         ' texts are added as they stand.
-        Dim reg_match As New Regex("[^A-Za-z0-9.,!$%#@*();:'<>-_+={}]")
+        Dim reg_match As New Regex("[^A-Za-z0-9.,!$@*();:'<>\-_+={}]")
         email_address = email_address & Label4.Text & ":%0A                                             "
         email_address = email_address & reg_match.Replace(TextBox4.Text, " ") & "%0A"
         email_address = email_address & Label5.Text & ":%0A                                             "
