@@ -636,20 +636,20 @@ Public Class Form1
             Dim fi As IO.FileInfo
             Array.Sort(aryFi, New clsCompareFileInfo)
             For Each fi In aryFi
-                Dim mBtn3 As New Button
-                mBtn3.Size = New Size(325, 20)
-                mBtn3.AutoSize = True
-                mBtn3.TextAlign = ContentAlignment.MiddleLeft
-                mBtn3.Text = fi.Name
-                AddHandler mBtn3.Click, New EventHandler(AddressOf Clickhandler)
+                Dim file_btn As New Button
+                file_btn.Size = New Size(325, 20)
+                file_btn.AutoSize = True
+                file_btn.TextAlign = ContentAlignment.MiddleLeft
+                file_btn.Text = fi.Name
+                AddHandler file_btn.Click, New EventHandler(AddressOf Clickhandler)
                 ' The text after the first dot decides the kind. Record names have no other dot,
                 ' so they yield exactly "xml"; anything else is shown as an attachment. The test
                 ' is case-sensitive.
                 If fi.Name.Substring(fi.Name.IndexOf(".") + 1) <> "xml" Then
                     ' Cyan is the "blue" the label above the list refers to.
-                    mBtn3.BackColor = Color.Cyan
+                    file_btn.BackColor = Color.Cyan
                 End If
-                panel1.Controls.Add(mBtn3)
+                panel1.Controls.Add(file_btn)
             Next
         End If
 
