@@ -572,14 +572,14 @@ Public Class Form1
             Dim reg_match As New Regex("[^A-Za-z0-9]")
             ' No ".xml" here, because the attached file keeps its own extension.
             Dim record_filename As String = main_directory & "/" & reg_match.Replace(TextBox4.Text, " ") & " " & reg_match.Replace(TextBox5.Text, " ") & " " & reg_match.Replace(TextBox6.Text, " ")
-            Dim [of] As New OpenFileDialog
-            If [of].ShowDialog = DialogResult.OK Then
+            Dim file_dialog As New OpenFileDialog
+            If file_dialog.ShowDialog = DialogResult.OK Then
                 ' Keeps only the part after the last directory separator, the file name without its folder.
-                record_filename = record_filename & " " & [of].FileName.Substring([of].FileName.LastIndexOf(Path.DirectorySeparatorChar) + 1)
+                record_filename = record_filename & " " & file_dialog.FileName.Substring(file_dialog.FileName.LastIndexOf(Path.DirectorySeparatorChar) + 1)
                 ' An attached .xml file gets ".txt" added, so that it is not taken for a record.
                 If record_filename.EndsWith(".xml", StringComparison.OrdinalIgnoreCase) Then record_filename = record_filename & ".txt"
                 ' Attaching the same file again to this record replaces the earlier copy.
-                File.Copy([of].FileName, record_filename, True)
+                File.Copy(file_dialog.FileName, record_filename, True)
                 ListFiles(sender, e)
             End If
         End If
