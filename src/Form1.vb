@@ -589,35 +589,35 @@ Public Class Form1
     ''' its label, a line break (%0A), the value and another line break.
     ''' </summary>
     Private Sub ButtonEmail_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim email_address As String = "mailto:?body=%0A%0A%0A"
+        Dim mailto_uri As String = "mailto:?body=%0A%0A%0A"
         ' Characters outside this set are replaced by a space so they do not break the URI. Label
         ' texts are added as they stand.
         Dim reg_match As New Regex("[^A-Za-z0-9.,!$@*();:'<>\-_+={}]")
-        email_address = email_address & Label4.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox4.Text, " ") & "%0A"
-        email_address = email_address & Label5.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox5.Text, " ") & "%0A"
-        email_address = email_address & Label6.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox6.Text, " ") & "%0A"
-        email_address = email_address & Label7.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox7.Text, " ") & "%0A"
-        email_address = email_address & Label8.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox8.Text, " ") & "%0A"
-        email_address = email_address & Label9.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox9.Text, " ") & "%0A"
-        email_address = email_address & Label10.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox10.Text, " ") & "%0A"
-        email_address = email_address & Label11.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox11.Text, " ") & "%0A"
-        email_address = email_address & Label12.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox12.Text, " ") & "%0A"
-        email_address = email_address & Label13.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox13.Text, " ") & "%0A"
-        email_address = email_address & Label14.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox14.Text, " ") & "%0A"
-        email_address = email_address & Label15.Text & ":%0A                                             "
-        email_address = email_address & reg_match.Replace(TextBox15.Text, " ") & "%0A"
-        Process.Start(email_address)
+        mailto_uri = mailto_uri & Label4.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox4.Text, " ") & "%0A"
+        mailto_uri = mailto_uri & Label5.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox5.Text, " ") & "%0A"
+        mailto_uri = mailto_uri & Label6.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox6.Text, " ") & "%0A"
+        mailto_uri = mailto_uri & Label7.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox7.Text, " ") & "%0A"
+        mailto_uri = mailto_uri & Label8.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox8.Text, " ") & "%0A"
+        mailto_uri = mailto_uri & Label9.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox9.Text, " ") & "%0A"
+        mailto_uri = mailto_uri & Label10.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox10.Text, " ") & "%0A"
+        mailto_uri = mailto_uri & Label11.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox11.Text, " ") & "%0A"
+        mailto_uri = mailto_uri & Label12.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox12.Text, " ") & "%0A"
+        mailto_uri = mailto_uri & Label13.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox13.Text, " ") & "%0A"
+        mailto_uri = mailto_uri & Label14.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox14.Text, " ") & "%0A"
+        mailto_uri = mailto_uri & Label15.Text & ":%0A                                             "
+        mailto_uri = mailto_uri & reg_match.Replace(TextBox15.Text, " ") & "%0A"
+        Process.Start(mailto_uri)
     End Sub
 
 
