@@ -139,7 +139,7 @@ Public Class Form1
         TextBox14.Size = New Size(400, 20)
         TextBox14.Location = New Point(250, 380)
         ' Multiline must be on for the 60-pixel height set below to take effect.
-        TextBox14.Multiline = "True"
+        TextBox14.Multiline = True
         TextBox14.Size = New Size(400, 60)
         TextBox14.ScrollBars = ScrollBars.Vertical
         TextBox14.AcceptsReturn = True
@@ -150,7 +150,7 @@ Public Class Form1
         Label15.Location = New Point(25, 450)
         TextBox15.Size = New Size(400, 20)
         TextBox15.Location = New Point(250, 450)
-        TextBox15.Multiline = "True"
+        TextBox15.Multiline = True
         TextBox15.Size = New Size(400, 60)
         TextBox15.ScrollBars = ScrollBars.Vertical
         TextBox15.AcceptsReturn = True
